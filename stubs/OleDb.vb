@@ -1,8 +1,6 @@
 ' Stand-in for Windows' Jet OLE DB provider (System.Data.OleDb), which does not run here. It keeps
 ' the provider's names, with only the members that Module1 calls, and hands the work on to
 ' Microsoft.Data.Sqlite: the Data Source of the Jet connection string is opened as an SQLite file.
-Imports System.Data.Common
-Imports Microsoft.Data.Sqlite
 
 Namespace Global.System.Data.OleDb
 

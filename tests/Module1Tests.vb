@@ -1,7 +1,3 @@
-Imports System.IO
-Imports Microsoft.Data.Sqlite
-Imports Xunit
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
