@@ -154,10 +154,12 @@ Module Module1
             SJDset.Tables(0).PrimaryKey = dcPks
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return
         Finally
             ConnectionA.Close()
         End Try
-        ' A new DataView is made on each call, so callers must read datavfj again after Fillsj.
+        ' A new DataView is made on each fill that succeeds, so callers must read datavfj again after
+        ' Fillsj. When the fill fails, datavfj keeps its earlier view.
         datavfj = New DataView(SJDset.Tables(0))  '将 DataTable 对象作为参数传递给 DataView 构造函数，重新创建一个与 DataTable 关联的 DataView 对象
 
     End Sub
@@ -198,28 +200,28 @@ Module Module1
         Dim MySQL = "SELECT * FROM " & BiaoMing & " WHERE " & LieMing & "=@cans"
 
         Try
-            Dim MyConnectionA As New OleDbConnection(MyConnectString)
-            Dim MyCommand As New OleDbCommand
-            MyCommand.Connection = MyConnectionA
-            MyCommand.CommandText = MySQL
-            MyCommand.Parameters.AddWithValue("@cans", Cans)
-            MyConnectionA.Open()
-            Dim MyDataReader1 As OleDbDataReader = MyCommand.ExecuteReader
-            Do While MyDataReader1.Read()
-                '用循环的话，最后只有一行，因为每一讲只有一个文件
+            Using MyConnectionA As New OleDbConnection(MyConnectString)
+                Dim MyCommand As New OleDbCommand
+                MyCommand.Connection = MyConnectionA
+                MyCommand.CommandText = MySQL
+                MyCommand.Parameters.AddWithValue("@cans", Cans)
+                MyConnectionA.Open()
+                Dim MyDataReader1 As OleDbDataReader = MyCommand.ExecuteReader
+                Do While MyDataReader1.Read()
+                    '用循环的话，最后只有一行，因为每一讲只有一个文件
 
-                Try
-                    If MyDataReader1.IsDBNull(fd) Then
-                        SelectOneStr = ""
-                    Else
-                        SelectOneStr = MyDataReader1.GetString(fd)
-                    End If
-                Catch ex As Exception
-                    Continue Do
-                End Try
-            Loop
-            MyConnectionA.Close()
-            MyConnectionA.Dispose()
+                    Try
+                        If MyDataReader1.IsDBNull(fd) Then
+                            SelectOneStr = ""
+                        Else
+                            SelectOneStr = MyDataReader1.GetString(fd)
+                        End If
+                    Catch ex As Exception
+                        Continue Do
+                    End Try
+                Loop
+                MyConnectionA.Close()
+            End Using
         Catch ex As Exception
             Exit Function
         End Try
@@ -260,32 +262,32 @@ Module Module1
         Dim textsx As String()
         Dim ziduan As String()
         Dim neirong As String()
-        Dim dbConnect As OleDbConnection = New OleDbConnection(MyConnectString)
-        dbConnect.Open()
+        Using dbConnect As OleDbConnection = New OleDbConnection(MyConnectString)
+            dbConnect.Open()
 
-        commandSQL = New OleDbCommand(MySQL, dbConnect)
-        If CanShu <> "" Then
-            textsx = CanShu.Split("|")
-            If textsx.Length = 2 Then
-                ziduan = textsx(0).Split(",")
-                ' Split takes a Char here, so only the first character of jgf acts as the
-                ' separator.
-                neirong = textsx(1).Split(jgf)
+            commandSQL = New OleDbCommand(MySQL, dbConnect)
+            If CanShu <> "" Then
+                textsx = CanShu.Split("|")
+                If textsx.Length = 2 Then
+                    ziduan = textsx(0).Split(",")
+                    ' Split takes a Char here, so only the first character of jgf acts as the
+                    ' separator.
+                    neirong = textsx(1).Split(jgf)
 
-                If ziduan.Length = neirong.Length Then
-                    For i As Integer = 0 To ziduan.Length - 1
-                        ' Every value is bound as a string, by position, so the name order must
-                        ' match the placeholder order in MySQL.
-                        commandSQL.Parameters.AddWithValue(ziduan(i), neirong(i))
-                    Next
+                    If ziduan.Length = neirong.Length Then
+                        For i As Integer = 0 To ziduan.Length - 1
+                            ' Every value is bound as a string, by position, so the name order must
+                            ' match the placeholder order in MySQL.
+                            commandSQL.Parameters.AddWithValue(ziduan(i), neirong(i))
+                        Next
+                    End If
                 End If
             End If
-        End If
 
-        commandSQL.ExecuteNonQuery()
+            commandSQL.ExecuteNonQuery()
 
-        dbConnect.Close()
-        dbConnect.Dispose()
+            dbConnect.Close()
+        End Using
 
     End Sub
 End Module

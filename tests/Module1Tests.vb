@@ -31,6 +31,14 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub Fillsj_LoadsEveryFormulaKeyedBySystemNumber()
+        ' As at start: no table filled yet, and the database file is missing.
+        SJDset.Tables.Clear()
+        datavfj = New DataView
+        File.Move("myfjsjk.mdb", "myfjsjk.bak")
+        Fillsj()
+        Assert.Equal(0, datavfj.Count)
+        File.Move("myfjsjk.bak", "myfjsjk.mdb", True)
+
         AddFormula("2", "麻黄汤", "外感风寒")
         AddFormula("10", "桂枝汤", "营卫不和")
 
