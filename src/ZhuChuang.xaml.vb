@@ -543,9 +543,9 @@ Partial Public Class ZhuChuang
                     jpxd_alist.Add(xs)  '相等的话，就把它加到相等的数组里
                 ElseIf qpstr = txtnr Then
                     qpxd_alist.Add(xs)  '相等的话，就把它加到相等的数组里
-                ElseIf jpstr Like txtnr & "*" Then  '就像是有一个原则，凡是精准的，不可以被其它比较模糊的所替代
+                ElseIf jpstr.StartsWith(txtnr, StringComparison.Ordinal) Then  '就像是有一个原则，凡是精准的，不可以被其它比较模糊的所替代
                     jpxs_alist.Add(xs)  '相似的话，就把它加到相似的数组里
-                ElseIf qpstr Like txtnr & "*" Then
+                ElseIf qpstr.StartsWith(txtnr, StringComparison.Ordinal) Then
                     qpxs_alist.Add(xs)  '相似的话，就把它加到相似的数组里
                 End If
 
@@ -683,8 +683,8 @@ Partial Public Class ZhuChuang
     End Sub
     Private Sub QingKongTxt() '单一检索时，每个文本获取焦点就清空其它文本
         If RBone.IsChecked = True Then '如果模式是单一检索模式的话，那么每一个文本开始获取焦点时，就清空其它的文本。
-            Txtfjmc.Text = ""
             gbtxtsr = 1
+            Txtfjmc.Text = ""
             Txtfjzz.Text = ""
             Txtfjks.Text = ""
             Txtfjlx.Text = ""
@@ -922,7 +922,7 @@ Partial Public Class ZhuChuang
     End Sub
     Private Sub webclientDownLoadwj()
 
-        Dim pach As String = "http://www.vendor-download.example/gb/software/妙用方剂V2.exe"
+        Dim pach As String = "https://www.vendor-download.example/gb/software/妙用方剂V2.exe"
         Dim fname As String = "linshi\妙用方剂V2.exe"
         Dim myWebClient As New System.Net.WebClient()
         Try
@@ -942,26 +942,26 @@ Partial Public Class ZhuChuang
     Private Function qubanbenxx() As String '取版本信息，如果取的信息是""，那么就采用现在的版本信息覆盖原版本信息
         Dim projectstr As String = "ww"
         Try
-            Dim nowCnn As New SqlConnection(myCnn)
-            Dim mysqlcom As New SqlCommand
-            mysqlcom.Connection = nowCnn
-            mysqlcom.CommandText = "select 公用值 from 金处方中医公用 where 项名称=@xmc"
-            mysqlcom.Parameters.AddWithValue("@xmc", "妙用方剂版本及大小")
-            nowCnn.Open()
-            Dim dr As SqlDataReader = mysqlcom.ExecuteReader
-            Do While dr.Read = True
-                Try
-                    If dr.IsDBNull(0) = True Then
-                        projectstr = ""
-                    Else
-                        projectstr = dr.GetString(0)
-                    End If
+            Using nowCnn As New SqlConnection(myCnn)
+                Dim mysqlcom As New SqlCommand
+                mysqlcom.Connection = nowCnn
+                mysqlcom.CommandText = "select 公用值 from 金处方中医公用 where 项名称=@xmc"
+                mysqlcom.Parameters.AddWithValue("@xmc", "妙用方剂版本及大小")
+                nowCnn.Open()
+                Dim dr As SqlDataReader = mysqlcom.ExecuteReader
+                Do While dr.Read = True
+                    Try
+                        If dr.IsDBNull(0) = True Then
+                            projectstr = ""
+                        Else
+                            projectstr = dr.GetString(0)
+                        End If
 
-                Catch
-                End Try
-            Loop
-            nowCnn.Close()
-            nowCnn.Dispose()
+                    Catch
+                    End Try
+                Loop
+                nowCnn.Close()
+            End Using
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
