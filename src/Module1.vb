@@ -85,7 +85,7 @@ Module Module1
         With AccessAdapter.DeleteCommand.Parameters
             ' Uses the Original version so that the delete matches the key as it was loaded, even
             ' after the row was edited.
-            Dim parDeleteA As OleDbParameter = AccessAdapter.DeleteCommand.Parameters.Add("@xitongbh", OleDbType.VarChar, 255, "方剂系统编号")
+            Dim parDeleteA As OleDbParameter = .Add("@xitongbh", OleDbType.VarChar, 255, "方剂系统编号")
             parDeleteA.SourceVersion = DataRowVersion.Original
         End With
 
