@@ -263,7 +263,7 @@ Partial Public Class ZhuChuang
             rowDef.MinHeight = 200
             fangji.RowDefinitions.Add(rowDef)
         Next
-        For i As Integer = 0 To 23
+        For i As Integer = qsind To zzind
             Dim fjgrid As New Grid
             fjgrid.Background = MyImageBrushfjbj
             fjgrid.Name = "f" & i.ToString
@@ -349,7 +349,6 @@ Partial Public Class ZhuChuang
         ChaKanQuanBu()  '将数据填充到
     End Sub
     Private Sub gridfjME(sender As Object, e As MouseEventArgs)
-        Dim fjnum As Integer = fangjialist.IndexOf(sender)
         sender.Background = MyImageBrushcsbj
 
     End Sub
@@ -529,7 +528,7 @@ Partial Public Class ZhuChuang
         '先把绝拼相等的放入数组，然后是全拼相等的，然后是绝拼相似的，
         '然后是全拼相似的
 
-        Dim txtnr As String = sender.Text.ToString.Trim()
+        Dim txtnr As String = sender.Text.Trim()
         Dim jpstr As String = ""
         Dim qpstr As String = ""
         Dim xs As String = ""
@@ -649,7 +648,7 @@ Partial Public Class ZhuChuang
         '将文本内容相关的查询出来
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
-        Dim txtnr As String = sender.Text.ToString.Trim()
+        Dim txtnr As String = sender.Text.Trim()
         Dim jpstr As String = ""
         Dim qpstr As String = ""
         Dim xs As String = ""
@@ -714,7 +713,7 @@ Partial Public Class ZhuChuang
         '将文本内容相关的查询出来
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
-        Dim txtnr As String = sender.Text.ToString.Trim()
+        Dim txtnr As String = sender.Text.Trim()
         Dim jpstr As String = ""
         Dim xs As String = ""
         If txtnr = "" Then '如果是个空白str，那么就不进行查询
@@ -767,7 +766,7 @@ Partial Public Class ZhuChuang
         '将文本内容相关的查询出来
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
-        Dim txtnr As String = sender.Text.ToString.Trim()
+        Dim txtnr As String = sender.Text.Trim()
         Dim jpstr As String = ""
         Dim xs As String = ""
         If txtnr = "" Then '如果是个空白str，那么就不进行查询
@@ -806,7 +805,7 @@ Partial Public Class ZhuChuang
         '将文本内容相关的查询出来
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
-        Dim txtnr As String = sender.Text.ToString.Trim()
+        Dim txtnr As String = sender.Text.Trim()
         Dim hszjs As Integer
         Dim jpstr As String = ""
         Dim xs As String = ""
@@ -858,7 +857,7 @@ Partial Public Class ZhuChuang
         '将文本内容相关的查询出来
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
-        Dim txtnr As String = sender.Text.ToString.Trim()
+        Dim txtnr As String = sender.Text.Trim()
         Dim jpstr As String = ""
         Dim xs As String = ""
         If txtnr = "" Then '如果是个空白str，那么就不进行查询
