@@ -583,37 +583,37 @@ Partial Public Class ZhuChuang
         Dim fjfystr As String = ""
         Dim fjzzstr As String = ""
         Dim fjzcstr As String = ""
-        Dim hshdf As Integer = -1
+        Dim fjhang As Integer = -1
         For i = qsind To zzind 'i代表0到23的数字
             If i + yejiange < cxjg_alist.Count Then  '如果i+yejiange+1小于总数，那么按正常显示，否则的话，隐藏
                 If fangjialist(i).Visibility = Visibility.Hidden Then '如果可以正常显示的话，就使它可见
                     fangjialist(i).Visibility = Visibility.Visible
                 End If
                 datavfj.Sort = "方剂系统编号"  '将数组排序
-                hshdf = datavfj.Find(cxjg_alist(i + yejiange).ToString)  '查找系统编号 
-                fjmc_alist(i).Tag = datavfj.Item(hshdf).Item(0).ToString  '绑定方剂号
-                fjmcstr = datavfj.Item(hshdf).Item(4).ToString
+                fjhang = datavfj.Find(cxjg_alist(i + yejiange).ToString)  '查找系统编号 
+                fjmc_alist(i).Tag = datavfj.Item(fjhang).Item(0).ToString  '绑定方剂号
+                fjmcstr = datavfj.Item(fjhang).Item(4).ToString
 
                 If fjmcstr.Length < 10 Then '如果字符长度小于10
                     fjmc_alist(i).Content = fjmcstr
                 Else
                     fjmc_alist(i).Content = fjmcstr.Substring(0, 8) & "…"
                 End If
-                fjfystr = datavfj.Item(hshdf).Item(7).ToString
+                fjfystr = datavfj.Item(fjhang).Item(7).ToString
                 If fjfystr.Length < 9 Then
                     fjfy_alist(i).Content = "方源：" & fjfystr
                 Else
                     fjfy_alist(i).Content = "方源：" & fjfystr.Substring(0, 8) & "…"
                 End If
 
-                fjzzstr = datavfj.Item(hshdf).Item(10).ToString
+                fjzzstr = datavfj.Item(fjhang).Item(10).ToString
                 If fjzzstr.Length < 9 Then
                     fjzz_alist(i).Content = "主治：" & fjzzstr
                 Else
                     fjzz_alist(i).Content = "主治：" & fjzzstr.Substring(0, 8) & "…"
                 End If
 
-                fjzcstr = datavfj.Item(hshdf).Item(8).ToString
+                fjzcstr = datavfj.Item(fjhang).Item(8).ToString
                 If fjzcstr.Length < 30 Then
                     fjzc_alist(i).Text = "组成：" & fjzcstr
                 Else
@@ -649,18 +649,18 @@ Partial Public Class ZhuChuang
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
         Dim txtnr As String = sender.Text.Trim()
-        Dim jpstr As String = ""
-        Dim qpstr As String = ""
+        Dim bzstr As String = ""
+        Dim zzstr As String = ""
         Dim xs As String = ""
         If txtnr = "" Then '如果是个空白str，那么就不进行查询
         Else
             For j As Integer = 0 To datavfj.Count - 1  '遍历方剂数组
-                jpstr = datavfj.Item(j).Item(12).ToString  '方剂病症 
-                qpstr = datavfj.Item(j).Item(10).ToString  '方剂主治 
+                bzstr = datavfj.Item(j).Item(12).ToString  '方剂病症 
+                zzstr = datavfj.Item(j).Item(10).ToString  '方剂主治 
                 xs = datavfj.Item(j).Item(0).ToString    '方剂号
-                If jpstr.IndexOf(txtnr) >= 0 Then
+                If bzstr.IndexOf(txtnr) >= 0 Then
                     jingque_alist.Add(xs)  '如果字符包含，那么把它加到精准数组中
-                ElseIf qpstr.IndexOf(txtnr) >= 0 Then
+                ElseIf zzstr.IndexOf(txtnr) >= 0 Then
                     mohu_alist.Add(xs)  '如果包含的话，那么加入到模糊查询中
                 End If
 
@@ -714,15 +714,15 @@ Partial Public Class ZhuChuang
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
         Dim txtnr As String = sender.Text.Trim()
-        Dim jpstr As String = ""
+        Dim ksstr As String = ""
         Dim xs As String = ""
         If txtnr = "" Then '如果是个空白str，那么就不进行查询
         Else
             For j As Integer = 0 To datavfj.Count - 1  '遍历方剂数组
-                jpstr = datavfj.Item(j).Item(13).ToString  '方剂科室 
+                ksstr = datavfj.Item(j).Item(13).ToString  '方剂科室 
                 xs = datavfj.Item(j).Item(0).ToString    '方剂号
 
-                If jpstr.IndexOf(txtnr) >= 0 Then
+                If ksstr.IndexOf(txtnr) >= 0 Then
                     Keshi_alist.Add(xs)  '如果字符包含，那么把它加到精准数组中
                 End If
 
@@ -767,14 +767,14 @@ Partial Public Class ZhuChuang
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
         Dim txtnr As String = sender.Text.Trim()
-        Dim jpstr As String = ""
+        Dim lxstr As String = ""
         Dim xs As String = ""
         If txtnr = "" Then '如果是个空白str，那么就不进行查询
         Else
             For j As Integer = 0 To datavfj.Count - 1  '遍历方剂数组
                 xs = datavfj.Item(j).Item(0).ToString    '方剂号
-                jpstr = datavfj.Item(j).Item(14).ToString  '方剂类型
-                If jpstr.IndexOf(txtnr) >= 0 Then
+                lxstr = datavfj.Item(j).Item(14).ToString  '方剂类型
+                If lxstr.IndexOf(txtnr) >= 0 Then
                     fjlx_alist.Add(xs)  '如果字符包含，那么把它加到精准数组中
                 End If
 
@@ -807,24 +807,24 @@ Partial Public Class ZhuChuang
 
         Dim txtnr As String = sender.Text.Trim()
         Dim hszjs As Integer
-        Dim jpstr As String = ""
+        Dim zcstr As String = ""
         Dim xs As String = ""
         hszjs = 0
         If txtnr = "" Then '如果是个空白str，那么就不进行查询
         Else
             txtnr = txtnr.Replace("，", ",")
-            Dim fjzzsz() = txtnr.Split(",")  '将字符串切割成数组
+            Dim ywsz() = txtnr.Split(",")  '将字符串切割成数组
 
             For j As Integer = 0 To datavfj.Count - 1  '遍历方剂数组
                 xs = datavfj.Item(j).Item(0).ToString    '方剂号
-                jpstr = datavfj.Item(j).Item(8).ToString  '药物组成 
+                zcstr = datavfj.Item(j).Item(8).ToString  '药物组成 
                 hszjs = 0 '每次都将集数设置为0
-                For k As Integer = 0 To fjzzsz.Count - 1   '遍历字符数组
-                    If jpstr.IndexOf(fjzzsz(k)) >= 0 Then  '如果能查到此项的话
+                For k As Integer = 0 To ywsz.Count - 1   '遍历字符数组
+                    If zcstr.IndexOf(ywsz(k)) >= 0 Then  '如果能查到此项的话
                         hszjs = hszjs + 1
                     End If
                 Next
-                If hszjs = fjzzsz.Count Then  '如果所含有的等于关键词的总数的话，就可以加入方剂中
+                If hszjs = ywsz.Count Then  '如果所含有的等于关键词的总数的话，就可以加入方剂中
                     bhyw_alist.Add(xs)
                 End If
             Next
@@ -858,14 +858,14 @@ Partial Public Class ZhuChuang
         '总体上的方法是，先将文本内容清除头尾空格后，如果不是仅含有空格的话，那么就进行查询
 
         Dim txtnr As String = sender.Text.Trim()
-        Dim jpstr As String = ""
+        Dim fystr As String = ""
         Dim xs As String = ""
         If txtnr = "" Then '如果是个空白str，那么就不进行查询
         Else
             For j As Integer = 0 To datavfj.Count - 1  '遍历方剂数组
                 xs = datavfj.Item(j).Item(0).ToString    '方剂号
-                jpstr = datavfj.Item(j).Item(7).ToString  '方剂来源
-                If jpstr.IndexOf(txtnr) >= 0 Then
+                fystr = datavfj.Item(j).Item(7).ToString  '方剂来源
+                If fystr.IndexOf(txtnr) >= 0 Then
                     txtfjfy_alist.Add(xs)  '如果字符包含，那么把它加到精准数组中
                 End If
 
