@@ -21,7 +21,7 @@ Partial Public Class ZhuChuang
     Dim cxjg_alist As New ArrayList '查询结果指标数组
     Dim qsind As Integer = 0 '起始指标
     Dim zzind As Integer = 23 '终止指标
-    Dim yejiange As Integer = 0 '现在翻页的级数，1代表跳一页，2代表跳两页，0代表在第一页
+    Dim yejiange As Integer = 0 '当前页第一个方剂的序号，每翻一页加减24，0代表在第一页
     Dim jpxd_alist As New ArrayList '绝拼相等
     Dim jpxs_alist As New ArrayList '绝拼相似
     Dim qpxd_alist As New ArrayList '全拼相等
